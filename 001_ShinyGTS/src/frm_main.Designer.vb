@@ -280,6 +280,7 @@ Partial Class frm_main
     '
     'TrayIcon
     '
+    Me.TrayIcon.ContextMenuStrip = Me.CMS_Tray
     Me.TrayIcon.Icon = CType(resources.GetObject("TrayIcon.Icon"), System.Drawing.Icon)
     Me.TrayIcon.Text = "Shiny GTS"
     Me.TrayIcon.Visible = True
