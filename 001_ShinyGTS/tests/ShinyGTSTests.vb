@@ -56,7 +56,7 @@ Public Class ShinyGTSTests
     Next
     query.AddRange(New Byte() {0, 0, 1, 0, 1})
     Using ds As New UdpClient()
-      ds.Client.ReceiveTimeout = 5000
+      ds.Client.ReceiveTimeout = 2000
       ds.Send(query.ToArray(), query.Count, "127.0.0.1", 53)
       Return ds.Receive(Nothing)
     End Using
@@ -121,8 +121,12 @@ Public Class ShinyGTSTests
     Using upstream As New UdpClient(New IPEndPoint(IPAddress.Loopback, 5300))
       Dim resolver As New Thread(Sub()
                                    Dim asker As IPEndPoint = Nothing
-                                   Dim query = upstream.Receive(asker)
-                                   upstream.Send(query.Concat(New Byte() {9, 9}).ToArray(), query.Length + 2, asker)
+                                   Try
+                                     Dim query = upstream.Receive(asker)
+                                     upstream.Send(query.Concat(New Byte() {9, 9}).ToArray(), query.Length + 2, asker)
+                                   Catch ex As Exception
+                                     ' The test ended before the relay
+                                   End Try
                                  End Sub) With {.IsBackground = True}
       resolver.Start()
       WithForm(Sub(form)
@@ -161,7 +165,7 @@ Public Class ShinyGTSTests
                  Assert.Equal(New Byte() {25, 0, 1, 0}, record.Skip(size).Take(4))
                Next
                Assert.Equal(New Byte() {1, 0}, Fetch(pages & "info.asp", {}))
-               Assert.Equal(New Byte(7) {}, Fetch("pokemondpds/common/setProfile.asp", {}))
+               Assert.Equal(New Byte(7) {}, Fetch(pages.Replace("worldexchange", "common") & "setProfile.asp", {}))
                Assert.Equal("Pokemon Sent: 2", Read(form, Function() form.lbl_sent.Text))
              End Sub)
   End Sub
@@ -204,16 +208,16 @@ Public Class ShinyGTSTests
 
   <Fact>
   Public Sub BlocksStandInTheOrderThatThePidChooses()
-    ' (PID >> 13) And 0x1F is 23: the blocks stand as D C B A
+    ' (PID >> 13) And 0x1F is 9: the blocks A B C D, each filled with its letter, stand as B C D A
     Dim pkm = MakePkm(236, 0)
-    BitConverter.GetBytes(23UI << 13).CopyTo(pkm, 0)
+    BitConverter.GetBytes(9UI << 13).CopyTo(pkm, 0)
     For i = 8 To &H87
-      pkm(i) = CByte(1 + (i - 8) \ 32)
+      pkm(i) = AscW("ABCD"((i - 8) \ 32))
     Next
     Dim encrypted = GTS.Crypt(pkm, True)
     Dim prng As New PokePRNG(BitConverter.ToUInt16(pkm, 6))
     For i = 8 To &H87 Step 2
-      Assert.Equal((4 - (i - 8) \ 32) * &H101, CInt(BitConverter.ToUInt16(encrypted, i) Xor (prng.NextNum() >> 16)))
+      Assert.Equal(AscW("BCDA"((i - 8) \ 32)) * &H101, CInt(BitConverter.ToUInt16(encrypted, i) Xor (prng.NextNum() >> 16)))
     Next
     Assert.Equal(pkm, GTS.Crypt(encrypted, False))
   End Sub
